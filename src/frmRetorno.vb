@@ -353,9 +353,9 @@ Public Class frmRetorno
                     ocorrenciaTitulo = Trim(Mid(retorno, 16, 2))
 
                     retorno = fluxoTexto.ReadLine
-                    DataCredito = Mid(retorno, 146, 2) & "/" & Mid(retorno, 148, 2) & "/" & Mid(retorno, 150, 4)
-                    If DataCredito = "  /  /  " Then DataCredito = Dataocorrencia
                     Dataocorrencia = Mid(retorno, 138, 2) & "/" & Mid(retorno, 140, 2) & "/" & Mid(retorno, 142, 4)
+                    DataCredito = Mid(retorno, 146, 2) & "/" & Mid(retorno, 148, 2) & "/" & Mid(retorno, 150, 4)
+                    If DataCredito = "  /  /    " Then DataCredito = Dataocorrencia
                     ValorPago = FormatCurrency(Mid(retorno, 78, 15) / 100, , , , )
 
 
@@ -449,9 +449,9 @@ Public Class frmRetorno
                 ocorrenciaTitulo = Trim(Mid(retorno, 16, 2))
 
                 retorno = fluxoTexto.ReadLine
-                DataCredito = Mid(retorno, 146, 2) & "/" & Mid(retorno, 148, 2) & "/" & Mid(retorno, 150, 4)
-                If DataCredito = "  /  /  " Then DataCredito = Dataocorrencia
                 Dataocorrencia = Mid(retorno, 138, 2) & "/" & Mid(retorno, 140, 2) & "/" & Mid(retorno, 142, 4)
+                DataCredito = Mid(retorno, 146, 2) & "/" & Mid(retorno, 148, 2) & "/" & Mid(retorno, 150, 4)
+                If DataCredito = "  /  /    " Then DataCredito = Dataocorrencia
                 ValorPago = FormatCurrency(Mid(retorno, 78, 15) / 100, , , , )
 
 
@@ -552,7 +552,7 @@ Public Class frmRetorno
         Try
             drRec = cmdRec.ExecuteReader()
             If drRec.Read() Then
-                If IsDBNull(drRec("NumBanco")) = numeroBanco Then
+                If Not IsDBNull(drRec("NumBanco")) AndAlso drRec("NumBanco") = numeroBanco Then
                     resp = numeroBanco
                 End If
             End If
