@@ -44,4 +44,75 @@ Public Class TestesRetorno
         Assert.NotEqual(Color.Red, linhas(0).DefaultCellStyle.ForeColor)
         Assert.Equal({"Existem Titulos Rejeitados!" & vbNewLine & "Verifique Os Titulos Destacados"}, Mensagens)
     End Sub
+
+    <Fact>
+    Sub Baixar400Itau_GravaPagamentoEMoveArquivo()
+        Dim form As frmRetorno = AbrirRetorno("1", Cliente, Titulo1234)
+        EscolherArquivo(form, "itau.ret", Itau(DetalheItau("06", "12345678", "1234", "0000000123456", "00")))
+        form.btnBaixar.PerformClick()
+        Assert.Equal("2024-03-16|1234.56|1234.56|16/03/2024 - 06 - LIQUIDAÇÃO NORMAL -  - obs", Consultar("SELECT Pagamento || '|' || valor || '|' || ValorPago || '|' || Obs AS r FROM recebimento"))
+        Assert.Contains("Titulo Numero: 00001234  Processado com Sucesso!!!", form.txtOcorrencias.Text)
+        Assert.EndsWith("Foram Processados : 1 Registros, no Valor de R$ 1.234,56", form.txtOcorrencias.Text)
+        Assert.True(File.Exists(App_Path() & "Retorno/Processados/itau.ret"))
+        Assert.False(File.Exists(App_Path() & "Retorno/itau.ret"))
+        Assert.Empty(Mensagens)
+    End Sub
+
+    Shared Function Santander(ParamArray titulos()() As String) As String()
+        Return {Linha(240, 1, "033", 143, "2"), Linha(240, 1, "033", 4, "12345678000195")}.Concat(titulos.SelectMany(Function(t) t)).ToArray()
+    End Function
+
+    ''' <summary>Os segmentos T e U de um título 240: datas DDMMAAAA, valores em centavos.</summary>
+    Shared Function TituloSantander(ocorrencia As String, numBanco As String, titulo As String, valor As String, dataOcorrencia As String, dataCredito As String) As String()
+        Return {Linha(240, 14, "T", 16, ocorrencia, 41, numBanco, 55, titulo, 70, "10032024", 78, valor, 144, "CLIENTE DO ARQUIVO"),
+                Linha(240, 14, "U", 18, "000000000000000", 78, valor, 123, "000000000000000", 138, dataOcorrencia, 146, dataCredito)}
+    End Function
+
+    <Fact>
+    Sub Abrir240Santander_DataDeCreditoEmBrancoEBaixa()
+        Dim form As frmRetorno = AbrirRetorno("1", Cliente, Titulo1234, "INSERT INTO recebimento (NumeroTitulo, NumBanco, idcliente, Emissao, valor) VALUES ('00005678', '87654321', 1, '2024-01-10', 50)")
+        EscolherArquivo(form, "santander.ret", Santander(TituloSantander("02", "87654321", "5678", "000000000000000", "12032024", "        "),
+                                                         TituloSantander("06", "12345678", "1234", "000000000123456", "15032024", "16032024")))
+        Assert.Equal("Retorno (Santander)", form.Text)
+        Dim linhas = form.dgvbaixamento.Rows
+        Assert.Equal({"CLIENTE DO ARQUIVO", "00005678 ", "87654321", "12/03/2024", "02", "ENTRADA CONFIRMADA - ", "12/03/2024"},
+                     {0, 1, 2, 3, 8, 9, 11}.Select(Function(i) linhas(0).Cells(i).Value.ToString))
+        Assert.Equal({"00001234 ", "15/03/2024", " 1.234,56", " 1.234,56", "06", "10/03/2024", "16/03/2024"},
+                     {1, 3, 4, 5, 8, 10, 11}.Select(Function(i) linhas(1).Cells(i).Value.ToString))
+        Assert.Equal(" 1.234,56", form.lblTotalPago.Text)
+        form.btnBaixar.PerformClick()
+        Assert.Equal(Today & "|12/03/2024 - 02 - ENTRADA CONFIRMADA -  - ", Consultar("SELECT Registro || '|' || Obs AS r FROM recebimento WHERE NumBanco = '87654321'"))
+        Assert.Equal("2024-03-16|1234.56", Consultar("SELECT Pagamento || '|' || ValorPago AS r FROM recebimento WHERE NumBanco = '12345678'"))
+        Assert.True(File.Exists(App_Path() & "Retorno/Processados/santander.ret"))
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Sub Limpar_EBaixarSemArquivoRecusado()
+        Dim form As frmRetorno = AbrirRetorno("1", Cliente, Titulo1234)
+        EscolherArquivo(form, "itau.ret", Itau(DetalheItau("06", "12345678", "1234", "0000000123456", "00")))
+        form.bntLimpar.PerformClick()
+        Assert.Equal(0, form.dgvbaixamento.Rows.Count)
+        Assert.Equal("", form.txtCaminho.Text)
+        form.btnBaixar.PerformClick()
+        Assert.Equal({"Nenhum Arquivo Selecionado !"}, Mensagens)
+        Assert.Equal(DBNull.Value, Consultar("SELECT Pagamento AS r FROM recebimento"))
+    End Sub
+
+    <Fact>
+    Sub PegaValorTituloEVerificaNumBanco()
+        Dim form As frmRetorno = AbrirRetorno("1", Titulo1234,
+            "INSERT INTO recebimento (NumBanco, Emissao, valor, Pagamento) VALUES ('1', '2024-01-10', 100, '2024-03-15'), ('2', '2024-01-10', 50, '2024-03-16'), (NULL, '2024-01-10', 30, NULL)")
+        Dim con As Object = OleDb("OleDbConnection", ConnectionString)
+        con.Open()
+        Assert.Equal(" 150,00", form.pegaValorTitulo(con, 1))
+        Assert.Equal(" 1.264,56", form.pegaValorTitulo(con, 2))
+        Assert.Equal(" 100,00", form.pegaValorTitulo(con, 3, "03/15/2024"))
+        Assert.Equal("Verifique se o mesmo existe no banco !", form.pegaValorTitulo(con, 3, "03/17/2024"))
+        Dim cmd As Object = OleDb("OleDbCommand", "", con)
+        Assert.Equal("12345678", form.verificaNumBanco(cmd, "12345678", Nothing))
+        Assert.Equal("", form.verificaNumBanco(cmd, "99999999", Nothing))
+        con.Close()
+        Assert.Empty(Mensagens)
+    End Sub
 End Class
