@@ -21,7 +21,7 @@ Module ModuloRetorno
     Public titulosErro As ArrayList = New ArrayList
     Public letra As String = ""
     Public numeros As String = ""
-    Public caminhoPDF As String = App_Path() & "\nfe\boletos\"
+    Public caminhoPDF As String = App_Path() & "\NFE\BOLETOS\"
     Public Downloads As String = "c:\users\" & Environment.UserName & "\Downloads\"
     Public conexaoempresa As OleDbConnection
 

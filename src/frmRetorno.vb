@@ -1024,7 +1024,7 @@ Public Class frmRetorno
         ' CarregarEmpresas sets TipoBcoDados, which AbreBancoDados uses to pick its connection
         ' branch, so it must run first.
         CarregarEmpresas()
-        AbreBancoDados(CódigoDaEmpresa)
+        AbreBancoDados(EMpresas.Código)
         If System.IO.File.Exists(App_Path() & "Retorno.ex") Then
             Dim dataArquivo As Date = FileSystem.FileDateTime(App_Path() & "\Retorno.ex")
             Me.Text &= " - " & dataArquivo

@@ -25,7 +25,7 @@ Module Ambiente
         Directory.SetCurrentDirectory(App_Path())
         If Directory.Exists(App_Path() & "Retorno") Then Directory.Delete(App_Path() & "Retorno", True)
         TipoBcoDados = ""
-        CriarBanco("empresa", "INSERT INTO empresa (Código, cgc, NomeDoBanco, TipoDataSQL, TipoBcoDados) VALUES (2, '12345678000195', 'emp01.mdb', '101', 'SQL')")
+        CriarBanco("empresa", "INSERT INTO empresa (Código, cgc, NomeDoBanco, TipoDataSQL, TipoBcoDados) VALUES (2, '12.345.678/0001-95', 'emp01.mdb', '101', 'SQL')")
         CriarBanco("bancos")
         CriarBanco("emp01", comandosEmp01)
         SaveSetting("Garmevio", "Empresa", "CódigoDaEmpresa", codigo)

@@ -2,8 +2,8 @@
 ''' Os trabalhos da janela Retorno, pelos seus botões, como o usuário os faz.
 ''' </summary>
 Public Class TestesRetorno
-    Const Cliente As String = "INSERT INTO clientes VALUES (1, 'CLIENTE UM LTDA')"
-    Const Titulo1234 As String = "INSERT INTO recebimento (NumeroTitulo, NumBanco, idcliente, Emissao, valor, Obs) VALUES ('00001234', '12345678', 1, '2024-01-10', 1234.56, 'obs')"
+    Public Const Cliente As String = "INSERT INTO clientes VALUES (1, 'CLIENTE UM LTDA')"
+    Public Const Titulo1234 As String = "INSERT INTO recebimento (NumeroTitulo, NumBanco, idcliente, Emissao, valor, Obs) VALUES ('00001234', '12345678', 1, '2024-01-10', 1234.56, 'obs')"
 
     Shared Function Itau(ParamArray detalhes() As String) As String()
         Return {Linha(400, 1, "02RETORNO01COBRANCA", 47, "EMPRESA PADRAO", 77, "341")}.Concat(detalhes).Concat({Linha(400, 1, "9")}).ToArray()

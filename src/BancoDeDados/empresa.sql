@@ -6,4 +6,4 @@ CREATE TABLE empresa (Código INTEGER PRIMARY KEY, NomeDaEmpresa TEXT, cgc TEXT,
   Servidor TEXT, NomeDoBanco TEXT, Usuario TEXT, Senha TEXT, TipoDataSQL TEXT,
   TipoBcoDados TEXT, Porta TEXT);
 INSERT INTO empresa (Código, NomeDaEmpresa, cgc, BancoDeDados, TipoDataSQL)
-VALUES (1, 'EMPRESA PADRAO', '12.345.678/0001-95', 'emp01.mdb', '103');
+VALUES (1, 'EMPRESA PADRAO', '12345678000195', 'emp01.mdb', '103');
