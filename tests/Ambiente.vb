@@ -23,7 +23,9 @@ Module Ambiente
         End If
         Global.LeituraDeRetornoRemessa.My.MyProject.Forms.frmRetorno = Nothing
         Directory.SetCurrentDirectory(App_Path())
-        If Directory.Exists(App_Path() & "Retorno") Then Directory.Delete(App_Path() & "Retorno", True)
+        For Each pasta As String In {"Retorno", "NFE"}
+            If Directory.Exists(App_Path() & pasta) Then Directory.Delete(App_Path() & pasta, True)
+        Next
         TipoBcoDados = ""
         CriarBanco("empresa", "INSERT INTO empresa (Código, cgc, NomeDoBanco, TipoDataSQL, TipoBcoDados) VALUES (2, '12.345.678/0001-95', 'emp01.mdb', '101', 'SQL')")
         CriarBanco("bancos")
