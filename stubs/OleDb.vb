@@ -48,19 +48,11 @@ Namespace Global.System.Data.OleDb
             Sqlite = New SqliteConnection("Data Source=" & Arquivo)
             Sqlite.Open()
             ColunasNumericas.Clear()
-            Dim tabelas As New List(Of String)
-            Using cmd As New SqliteCommand("SELECT name FROM sqlite_master WHERE type = 'table'", Sqlite), dr = cmd.ExecuteReader()
+            Using cmd As New SqliteCommand("SELECT p.name, p.type FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table'", Sqlite), dr = cmd.ExecuteReader()
                 While dr.Read
-                    tabelas.Add(dr.GetString(0))
+                    If Regex.IsMatch(dr.GetString(1), "INT|REAL|FLOA|DOUB|NUM|DEC", RegexOptions.IgnoreCase) Then ColunasNumericas.Add(dr.GetString(0).ToLowerInvariant)
                 End While
             End Using
-            For Each tabela As String In tabelas
-                Using cmd As New SqliteCommand("PRAGMA table_info(""" & tabela & """)", Sqlite), dr = cmd.ExecuteReader()
-                    While dr.Read
-                        If Regex.IsMatch(dr("type").ToString, "INT|REAL|FLOA|DOUB|NUM|DEC", RegexOptions.IgnoreCase) Then ColunasNumericas.Add(dr("name").ToString.ToLowerInvariant)
-                    End While
-                End Using
-            Next
         End Sub
 
         Public Sub Close()
@@ -141,9 +133,6 @@ Namespace Global.System.Data.OleDb
         ' last) and isnull(x); dates are stored as 'yyyy-mm-dd'. A text parameter bound to a
         ' numeric column is converted with the regional settings, as Jet does.
         Private Function Preparar() As SqliteCommand
-            If Connection Is Nothing OrElse Connection.Sqlite Is Nothing Then
-                Throw New InvalidOperationException("A conexão não está aberta.")
-            End If
             Dim sql As String = Regex.Replace(CommandText, "#(\d{4})[/-](\d{1,2})[/-](\d{1,2})#", Function(m) DataSqlite(m.Groups(1).Value, m.Groups(2).Value, m.Groups(3).Value))
             sql = Regex.Replace(sql, "#(\d{1,2})[/-](\d{1,2})[/-](\d{4})#", Function(m) DataSqlite(m.Groups(3).Value, m.Groups(1).Value, m.Groups(2).Value))
             sql = Regex.Replace(sql, "'(\d{4})/(\d{1,2})/(\d{1,2})'", Function(m) DataSqlite(m.Groups(1).Value, m.Groups(2).Value, m.Groups(3).Value))
@@ -182,7 +171,6 @@ Namespace Global.System.Data.OleDb
         Default Public ReadOnly Property Item(name As String) As Object
             Get
                 Dim i As Integer = Nomes.FindIndex(Function(n) String.Equals(n, name, StringComparison.OrdinalIgnoreCase))
-                If i < 0 Then Throw New IndexOutOfRangeException(name)
                 Return Linhas(atual)(i)
             End Get
         End Property
