@@ -135,7 +135,10 @@ Namespace Global.System.Data.OleDb
         Private Function Preparar() As SqliteCommand
             Dim sql As String = Regex.Replace(CommandText, "#(\d{4})[/-](\d{1,2})[/-](\d{1,2})#", Function(m) DataSqlite(m.Groups(1).Value, m.Groups(2).Value, m.Groups(3).Value))
             sql = Regex.Replace(sql, "#(\d{1,2})[/-](\d{1,2})[/-](\d{4})#", Function(m) DataSqlite(m.Groups(3).Value, m.Groups(1).Value, m.Groups(2).Value))
-            sql = Regex.Replace(sql, "'(\d{4})/(\d{1,2})/(\d{1,2})'", Function(m) DataSqlite(m.Groups(1).Value, m.Groups(2).Value, m.Groups(3).Value))
+            ' On SQLOLEDB this stands for the server's date format, which the company's TipoDataSQL
+            ' records: 'yyyy/mm/dd' where it is "101", 'yyyy/dd/mm' otherwise.
+            Dim mes As Integer = If(Connection.Jet OrElse LeituraDeRetornoRemessa.ModuloRetorno.TipoDataSql = "101", 2, 3)
+            sql = Regex.Replace(sql, "'(\d{4})/(\d{1,2})/(\d{1,2})'", Function(m) DataSqlite(m.Groups(1).Value, m.Groups(mes).Value, m.Groups(5 - mes).Value))
             sql = Regex.Replace(sql, "isnull\(([^()]*)\)", "($1 IS NULL)", RegexOptions.IgnoreCase)
             Dim colunas As MatchCollection = Regex.Matches(sql, "(\w+)\s*[=<>]+\s*\?")
             Dim cmd As New SqliteCommand(sql, Connection.Sqlite)

@@ -27,7 +27,7 @@ Module Ambiente
             If Directory.Exists(App_Path() & pasta) Then Directory.Delete(App_Path() & pasta, True)
         Next
         TipoBcoDados = ""
-        CriarBanco("empresa", "INSERT INTO empresa (Código, cgc, NomeDoBanco, TipoDataSQL, TipoBcoDados) VALUES (2, '12.345.678/0001-95', 'emp01.mdb', '101', 'SQL')")
+        CriarBanco("empresa", "INSERT INTO empresa (Código, cgc, NomeDoBanco, TipoDataSQL, TipoBcoDados) VALUES (2, '12.345.678/0001-95', 'emp01.mdb', '103', 'SQL')")
         CriarBanco("bancos")
         CriarBanco("emp01", comandosEmp01)
         SaveSetting("Garmevio", "Empresa", "CódigoDaEmpresa", codigo)
