@@ -67,10 +67,11 @@ Public Class frmRetorno
             Dim Empresa As String
             Empresa = Mid(retorno, 47, 30)
             retorno = fluxoTexto.ReadLine
-            ' Positions 4-17 of the second line hold a 14-character company identifier, compared
-            ' with cgc once its dots, slashes and dashes are removed. On a mismatch the sub exits
-            ' with the grid cleared and txtCaminho empty, so btnBaixar refuses to run.
-            If EliminaPontoseBarras(EMpresas.cgc) <> Trim(Mid(retorno, 4, 14)) Then
+            ' Positions 4-17 of the second line (19-32 of a 240-column lot header) hold a 14-character
+            ' company identifier, compared with cgc once its dots, slashes and dashes are removed.
+            ' On a mismatch the sub exits with the grid cleared and txtCaminho empty, so btnBaixar
+            ' refuses to run.
+            If EliminaPontoseBarras(EMpresas.cgc) <> Trim(Mid(retorno, If(Len(retorno) = 400, 4, 19), 14)) Then
                 MsgBox("Atenção! Arquivo inválido, este arquivo pertence a empresa: " & Empresa, MsgBoxStyle.Critical)
                 Exit Sub
             End If
@@ -78,8 +79,8 @@ Public Class frmRetorno
             MsgBox("Erro: " & excpt.Message, MsgBoxStyle.Information, "Garmevio!")
         Finally
             ' Finally also runs after the Exit Sub above, so the reader is closed on the
-            ' rejected-company path too.
-            fluxoTexto.Close()
+            ' rejected-company path too. A file that could not be opened leaves no reader to close.
+            fluxoTexto?.Close()
         End Try
 
         If Arquivo = Nothing Then
@@ -157,6 +158,8 @@ Public Class frmRetorno
         Catch excep As Exception
             MsgBox("Erro: " & excep.Message, MsgBoxStyle.Information, "Garmevio")
 
+        Finally
+            conexao.Close()
         End Try
         Me.Cursor = Cursors.Default
     End Sub
@@ -355,7 +358,7 @@ Public Class frmRetorno
                     retorno = fluxoTexto.ReadLine
                     Dataocorrencia = Mid(retorno, 138, 2) & "/" & Mid(retorno, 140, 2) & "/" & Mid(retorno, 142, 4)
                     DataCredito = Mid(retorno, 146, 2) & "/" & Mid(retorno, 148, 2) & "/" & Mid(retorno, 150, 4)
-                    If DataCredito = "  /  /    " Then DataCredito = Dataocorrencia
+                    If DataCredito = "  /  /    " Or DataCredito = "00/00/0000" Then DataCredito = Dataocorrencia
                     ValorPago = FormatCurrency(Mid(retorno, 78, 15) / 100, , , , )
 
 
@@ -406,7 +409,10 @@ Public Class frmRetorno
             Finally
                 ' The readers may already have closed fluxoTexto; closing a StreamReader again has
                 ' no effect.
-                fluxoTexto.Close()
+                fluxoTexto?.Close()
+                ' A reader stopped by an error leaves its connections open; they are closed here.
+                conOcorrencia.Close()
+                conexao?.Close()
             End Try
         End If
     End Sub
@@ -451,7 +457,7 @@ Public Class frmRetorno
                 retorno = fluxoTexto.ReadLine
                 Dataocorrencia = Mid(retorno, 138, 2) & "/" & Mid(retorno, 140, 2) & "/" & Mid(retorno, 142, 4)
                 DataCredito = Mid(retorno, 146, 2) & "/" & Mid(retorno, 148, 2) & "/" & Mid(retorno, 150, 4)
-                If DataCredito = "  /  /    " Then DataCredito = Dataocorrencia
+                If DataCredito = "  /  /    " Or DataCredito = "00/00/0000" Then DataCredito = Dataocorrencia
                 ValorPago = FormatCurrency(Mid(retorno, 78, 15) / 100, , , , )
 
 
@@ -862,6 +868,8 @@ Public Class frmRetorno
             End If
         Catch excepl As Exception
             MsgBox("Erro: " & excepl.Message, MsgBoxStyle.Information, "Garmevio!")
+        Finally
+            conbusca.Close()
         End Try
         Return retorno
     End Function

@@ -8,11 +8,20 @@ Public Class TestesRegras
     <Fact>
     Sub ArquivosRecusados_OutraEmpresaNaoRetornoEVazio()
         Dim form As frmRetorno = AbrirRetorno("1")
+        ' Um arquivo travado por outro programa não abre: só as mensagens de erro, sem queda.
+        Directory.CreateDirectory(App_Path() & "Retorno")
+        Using travado As New FileStream(App_Path() & "Retorno/travado.ret", FileMode.Create, FileAccess.Write, FileShare.None)
+            ArquivoEscolhido = travado.Name
+            form.btnProcurar.PerformClick()
+        End Using
+        Assert.Equal(2, Mensagens.Count)
+        Assert.All(Mensagens, Sub(m) Assert.StartsWith("Erro: ", m))
+        Mensagens.Clear()
         EscolherArquivo(form, "outra.ret", Linha(400, 1, "02RETORNO", 47, "OUTRA EMPRESA", 77, "341"), Linha(400, 1, "1", 4, "99999999000199"))
         EscolherArquivo(form, "remessa.ret", Linha(400, 1, "01REMESSA", 77, "341"), Linha(400, 1, "1", 4, "12345678000195"))
         EscolherArquivo(form, "vazio.ret")
-        EscolherArquivo(form, "remessa240.ret", Linha(240, 1, "033", 143, "1"), Linha(240, 1, "033", 4, "12345678000195"))
-        EscolherArquivo(form, "caixa240.ret", Linha(240, 1, "104", 143, "2"), Linha(240, 1, "104", 4, "12345678000195"))
+        EscolherArquivo(form, "remessa240.ret", Linha(240, 1, "033", 143, "1"), Linha(240, 1, "033", 19, "12345678000195"))
+        EscolherArquivo(form, "caixa240.ret", Linha(240, 1, "104", 143, "2"), Linha(240, 1, "104", 19, "12345678000195"))
         Assert.Equal({"Atenção! Arquivo inválido, este arquivo pertence a empresa: " & "OUTRA EMPRESA".PadRight(30),
                       "Atenção!, Este Arquivo Não é De Retorno.",
                       "Atenção! Arquivo inválido, este arquivo pertence a empresa: ",
@@ -42,9 +51,9 @@ Public Class TestesRegras
     <Fact>
     Sub Abrir240Inter_CgcLinhas59EBoletoMovido()
         Dim boleto As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "Downloads", "boleto-77766655544.pdf")
-        Dim arquivo As String() = {Linha(240, 1, "077", 143, "2"), Linha(240, 1, "077", 4, "12345678000195", 19, "12345678000195"),
+        Dim arquivo As String() = {Linha(240, 1, "077", 143, "2"), Linha(240, 1, "077", 19, "12345678000195"),
                                    Linha(240, 14, "T", 16, "06", 41, "77766655544", 55, "4321", 70, "10032024", 78, "000000000005000", 144, "CLIENTE INTER", 175, "59"),
-                                   Linha(240, 14, "U", 18, "000000000000000", 78, "000000000005000", 123, "000000000000000", 138, "15032024", 146, "16032024"),
+                                   Linha(240, 14, "U", 18, "000000000000000", 78, "000000000005000", 123, "000000000000000", 138, "15032024", 146, "00000000"),
                                    Linha(240, 14, "T", 16, "06", 41, "11111111111", 55, "9999", 175, "30")}
         Dim form As frmRetorno = AbrirRetorno("1", "INSERT INTO recebimento (NumeroTitulo, NumBanco, Emissao, valor) VALUES ('00004321', '77766655544', '2024-01-10', 50)")
         Directory.CreateDirectory(Path.GetDirectoryName(boleto))
@@ -52,10 +61,10 @@ Public Class TestesRegras
         EscolherArquivo(form, "inter240.ret", arquivo)
         Assert.Equal("Retorno (Banco Inter)", form.Text)
         Assert.Equal(1, form.dgvbaixamento.Rows.Count)
-        Assert.Equal({"00004321 ", "77766655544", "15/03/2024", " 50,00", "06", "PAGO", "16/03/2024"},
+        Assert.Equal({"00004321 ", "77766655544", "15/03/2024", " 50,00", "06", "PAGO", "15/03/2024"},
                      {1, 2, 3, 5, 8, 9, 11}.Select(Function(i) form.dgvbaixamento.Rows(0).Cells(i).Value.ToString))
         form.btnBaixar.PerformClick()
-        Assert.Equal("2024-03-16", Consultar("SELECT Pagamento AS r FROM recebimento"))
+        Assert.Equal("2024-03-15", Consultar("SELECT Pagamento AS r FROM recebimento"))
         Assert.True(File.Exists(App_Path() & "NFE/BOLETOS/00004321.pdf"))
         Assert.False(File.Exists(boleto))
         Assert.Empty(Mensagens)

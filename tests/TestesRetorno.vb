@@ -59,7 +59,7 @@ Public Class TestesRetorno
     End Sub
 
     Shared Function Santander(ParamArray titulos()() As String) As String()
-        Return {Linha(240, 1, "033", 143, "2"), Linha(240, 1, "033", 4, "12345678000195")}.Concat(titulos.SelectMany(Function(t) t)).ToArray()
+        Return {Linha(240, 1, "033", 143, "2"), Linha(240, 1, "033", 19, "12345678000195")}.Concat(titulos.SelectMany(Function(t) t)).ToArray()
     End Function
 
     ''' <summary>Os segmentos T e U de um título 240: datas DDMMAAAA, valores em centavos.</summary>
@@ -70,19 +70,23 @@ Public Class TestesRetorno
 
     <Fact>
     Sub Abrir240Santander_DataDeCreditoEmBrancoEBaixa()
-        Dim form As frmRetorno = AbrirRetorno("1", Cliente, Titulo1234, "INSERT INTO recebimento (NumeroTitulo, NumBanco, idcliente, Emissao, valor) VALUES ('00005678', '87654321', 1, '2024-01-10', 50)")
+        Dim form As frmRetorno = AbrirRetorno("1", Cliente, Titulo1234, "INSERT INTO recebimento (NumeroTitulo, NumBanco, idcliente, Emissao, valor) VALUES ('00005678', '87654321', 1, '2024-01-10', 50), ('01234567', '12345670', 1, '2024-01-10', 9)")
         EscolherArquivo(form, "santander.ret", Santander(TituloSantander("02", "87654321", "5678", "000000000000000", "12032024", "        "),
-                                                         TituloSantander("06", "12345678", "1234", "000000000123456", "15032024", "16032024")))
+                                                         TituloSantander("06", "12345678", "1234", "000000000123456", "15032024", "16032024"),
+                                                         TituloSantander("09", "12345670", "1234567", "000000000000000", "14032024", "00000000")))
         Assert.Equal("Retorno (Santander)", form.Text)
         Dim linhas = form.dgvbaixamento.Rows
         Assert.Equal({"CLIENTE DO ARQUIVO", "00005678 ", "87654321", "12/03/2024", "02", "ENTRADA CONFIRMADA - ", "12/03/2024"},
                      {0, 1, 2, 3, 8, 9, 11}.Select(Function(i) linhas(0).Cells(i).Value.ToString))
         Assert.Equal({"00001234 ", "15/03/2024", " 1.234,56", " 1.234,56", "06", "10/03/2024", "16/03/2024"},
                      {1, 3, 4, 5, 8, 10, 11}.Select(Function(i) linhas(1).Cells(i).Value.ToString))
+        ' Sete algarismos também ganham o zero à esquerda; crédito zerado usa a data da ocorrência.
+        Assert.Equal({"01234567 ", "14/03/2024"}, {1, 11}.Select(Function(i) linhas(2).Cells(i).Value.ToString))
         Assert.Equal(" 1.234,56", form.lblTotalPago.Text)
         form.btnBaixar.PerformClick()
         Assert.Equal(Today & "|12/03/2024 - 02 - ENTRADA CONFIRMADA -  - ", Consultar("SELECT Registro || '|' || Obs AS r FROM recebimento WHERE NumBanco = '87654321'"))
         Assert.Equal("2024-03-16|1234.56", Consultar("SELECT Pagamento || '|' || ValorPago AS r FROM recebimento WHERE NumBanco = '12345678'"))
+        Assert.Equal("2024-03-14", Consultar("SELECT Pagamento AS r FROM recebimento WHERE NumBanco = '12345670'"))
         Assert.True(File.Exists(App_Path() & "Retorno/Processados/santander.ret"))
         Assert.Empty(Mensagens)
     End Sub
