@@ -163,13 +163,13 @@ err_nome:
     End Function
     '** TIRA PONTO OU BARRAS DAS COMPRAS **'
     Public Function EliminaPontoseBarras(ByVal texto As String)
-        Dim CarniceOut As String
-        CarniceOut = Trim(texto)
+        Dim textoOriginal As String
+        textoOriginal = Trim(texto)
         texto = ""
-        For Loop_Index = 1 To Len(CarniceOut)
+        For Loop_Index = 1 To Len(textoOriginal)
             'Uso do If para eliminar os pontos ou barras!
-            If IsNumeric(Mid(CarniceOut, Loop_Index, 1)) = True Then
-                texto = texto + Mid(CarniceOut, Loop_Index, 1)
+            If IsNumeric(Mid(textoOriginal, Loop_Index, 1)) = True Then
+                texto = texto + Mid(textoOriginal, Loop_Index, 1)
             End If
         Next
         Return texto

@@ -578,16 +578,16 @@ Public Class frmRetorno
     ''' must already be open.
     ''' </summary>
     Public Function montaObs(obs As String, conObs As OleDbConnection, numBanco As String, numTitulo As String) As String
-        Dim comandoo As String
+        Dim comando As String
         Dim filtro As String
         If numBanco <> "" Then
-            comandoo = "SELECT Obs FROM recebimento WHERE NumBanco = ?"
+            comando = "SELECT Obs FROM recebimento WHERE NumBanco = ?"
             filtro = numBanco
         Else
-            comandoo = "SELECT Obs FROM recebimento WHERE NumeroTitulo = ?"
+            comando = "SELECT Obs FROM recebimento WHERE NumeroTitulo = ?"
             filtro = Trim(numTitulo)
         End If
-        Dim cmdObs As OleDbCommand = New OleDbCommand(comandoo, conObs)
+        Dim cmdObs As OleDbCommand = New OleDbCommand(comando, conObs)
         cmdObs.Parameters.AddWithValue("?", filtro)
         Dim drObs As OleDbDataReader
         Try
@@ -853,7 +853,7 @@ Public Class frmRetorno
     ''' </summary>
     Public Function getBuscaNumBanco(NumBanco As String)
         Dim conbusca As New OleDbConnection
-        Dim retorno As Object
+        Dim numeroTitulo As Object
         conbusca = New OleDbConnection(ConnectionString)
         Dim cmdbusca As New OleDbCommand("SELECT numerotitulo,numbanco from recebimento where numbanco=?", conbusca)
         cmdbusca.Parameters.AddWithValue("?", If(NumBanco, ""))
@@ -862,16 +862,16 @@ Public Class frmRetorno
         Try
             Dim dadosbusca As OleDbDataReader = cmdbusca.ExecuteReader
             If dadosbusca.Read Then
-                retorno = dadosbusca("numerotitulo")
+                numeroTitulo = dadosbusca("numerotitulo")
             Else
-                retorno = ""
+                numeroTitulo = ""
             End If
         Catch excepl As Exception
             MsgBox("Erro: " & excepl.Message, MsgBoxStyle.Information, "Garmevio!")
         Finally
             conbusca.Close()
         End Try
-        Return retorno
+        Return numeroTitulo
     End Function
 
     Private Sub addLinha(ByVal nome As String, ByVal numeroDoTitulo As String, ByVal numeroBanco As String, ByVal dataOcorrencia As String, ByVal valorTitulo As String, ByVal valorPago As String, ByVal multa As String, ByVal outrosCreditos As String, codOcorrencia As String, vecto As String, datcredito As String)
@@ -906,7 +906,7 @@ Public Class frmRetorno
                                          datcredito}
             dgvbaixamento.Rows.Add(NovaLinha)
         Else
-            Dim novalinhaa() As String = {"Erro, Conferir!",
+            Dim linhaErro() As String = {"Erro, Conferir!",
                                           "Erro, Conferir!",
                                           "Erro, Conferir!",
                                           "Erro, Conferir!",
@@ -917,7 +917,7 @@ Public Class frmRetorno
                                           "Erro, Conferir!",
                                           "Erro, Conferir!",
                                           "Erro, Conferir!"}
-            dgvbaixamento.Rows.Add(novalinhaa)
+            dgvbaixamento.Rows.Add(linhaErro)
 
 
         End If
