@@ -106,9 +106,7 @@ err_nome:
         End If
 
 
-        Dim semPontodosCodigos = cod
-
-        Return semPontodosCodigos
+        Return cod
 
     End Function
 

@@ -184,7 +184,7 @@ Public Class frmRetorno
         End If
 
         conexao = New OleDbConnection(ConnectionString)
-        If conexao.State = 0 Then conexao.Open()
+        If conexao.State = ConnectionState.Closed Then conexao.Open()
         While fluxoTexto.EndOfStream = False
             retorno = fluxoTexto.ReadLine
             tipoLinha = Mid(retorno, 1, 1)
@@ -210,9 +210,9 @@ Public Class frmRetorno
                         ' formats as "R$ 1.234,56" where "." groups thousands. The dot is removed
                         ' before the text converts back to Double.
                         ValorPago = FormatCurrency(Mid(retorno, 254, 13) / 100, , , , ).Replace(".", "")
-                        MultaJuros = FormatCurrency(Convert.ToDouble(Mid(retorno, 267, 13) / 100), , , , ).Replace(".", "")
+                        MultaJuros = FormatCurrency(Mid(retorno, 267, 13) / 100, , , , ).Replace(".", "")
                         outrosCreditos = FormatCurrency(Mid(retorno, 280, 13) / 100, , , , ).Replace(".", "")
-                        ValorTítulo = FormatCurrency(Convert.ToDouble(Mid(retorno, 153, 13) / 100), , , , ).Replace(".", "")
+                        ValorTítulo = FormatCurrency(Mid(retorno, 153, 13) / 100, , , , ).Replace(".", "")
 
                     Case 237
                         Nome = "Nao Informado"
@@ -229,9 +229,9 @@ Public Class frmRetorno
                         DataCredito = Mid(retorno, 296, 2) & "/" & Mid(retorno, 298, 2) & "/20" & Mid(retorno, 300, 2)
                         If DataCredito = "  /  /20  " Or DataCredito = "00/00/2000" Then DataCredito = Dataocorrencia
                         ValorPago = FormatCurrency(Mid(retorno, 254, 13) / 100, , , , ).Replace(".", "")
-                        MultaJuros = FormatCurrency(Convert.ToDouble(Mid(retorno, 267, 13) / 100), , , , ).Replace(".", "")
+                        MultaJuros = FormatCurrency(Mid(retorno, 267, 13) / 100, , , , ).Replace(".", "")
                         outrosCreditos = FormatCurrency(Mid(retorno, 280, 13) / 100, , , , ).Replace(".", "")
-                        ValorTítulo = FormatCurrency(Convert.ToDouble(Mid(retorno, 153, 13) / 100), , , , ).Replace(".", "")
+                        ValorTítulo = FormatCurrency(Mid(retorno, 153, 13) / 100, , , , ).Replace(".", "")
 
                     Case "077"
                         Nome = Trim(Mid(retorno, 182, 40))
@@ -249,7 +249,7 @@ Public Class frmRetorno
                         ' so both stay zero.
                         MultaJuros = 0
                         outrosCreditos = 0
-                        ValorTítulo = FormatCurrency(Convert.ToDouble(Mid(retorno, 125, 13) / 100), , , , ).Replace(".", "")
+                        ValorTítulo = FormatCurrency(Mid(retorno, 125, 13) / 100, , , , ).Replace(".", "")
                         MultaJuros += outrosCreditos
                         ValorPago -= MultaJuros
                 End Select
@@ -283,7 +283,7 @@ Public Class frmRetorno
                 Catch excEmp As Exception
                     MsgBox("Erro: " & Err.Description)
                 End Try
-                addLinha(Nome, NumeroDoTitulo, numeroBanco, Convert.ToString(Dataocorrencia), Replace(FormatCurrency(ValorTítulo, , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(ValorPago), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(MultaJuros), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(outrosCreditos), , , , ), "R$", ""), ocorrenciaTitulo, vecto, DataCredito)
+                addLinha(Nome, NumeroDoTitulo, numeroBanco, Dataocorrencia, Replace(FormatCurrency(ValorTítulo, , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(ValorPago), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(MultaJuros), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(outrosCreditos), , , , ), "R$", ""), ocorrenciaTitulo, vecto, DataCredito)
                 MultaJuros += outrosCreditos
                 ValorPago -= MultaJuros
 
@@ -346,7 +346,7 @@ Public Class frmRetorno
                 If tipoLinha = "T" Then
 
                     ' Values are 15 digits in cents: "000000000012345" gives 123.45.
-                    ValorTítulo = Convert.ToDouble(Mid(retorno, 78, 15) / 100)
+                    ValorTítulo = Mid(retorno, 78, 15) / 100
                     ' 240-column dates carry a four-digit year (DDMMYYYY).
                     vecto = Mid(retorno, 70, 2) & "/" & Mid(retorno, 72, 2) & "/" & Mid(retorno, 74, 4)
 
@@ -362,7 +362,7 @@ Public Class frmRetorno
                     ValorPago = FormatCurrency(Mid(retorno, 78, 15) / 100, , , , )
 
 
-                    MultaJuros = Convert.ToDouble(Mid(retorno, 18, 15) / 100)
+                    MultaJuros = Mid(retorno, 18, 15) / 100
                     outrosCreditos = Mid(retorno, 123, 15) / 100
 
                     ' Each rejected title ("03") raises its own message while the file is read.
@@ -370,7 +370,7 @@ Public Class frmRetorno
                         MsgBox("Titulo: " & NumeroDoTitulo & "")
                     End If
 
-                    addLinha(Nome, NumeroDoTitulo, numeroBanco, Convert.ToString(Dataocorrencia), Replace(FormatCurrency(ValorTítulo, , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(ValorPago), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(MultaJuros), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(outrosCreditos), , , , ), "R$", ""), ocorrenciaTitulo, vecto, DataCredito)
+                    addLinha(Nome, NumeroDoTitulo, numeroBanco, Dataocorrencia, Replace(FormatCurrency(ValorTítulo, , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(ValorPago), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(MultaJuros), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(outrosCreditos), , , , ), "R$", ""), ocorrenciaTitulo, vecto, DataCredito)
                     MultaJuros += outrosCreditos
                     ValorPago -= MultaJuros
                 End If
@@ -446,7 +446,7 @@ Public Class frmRetorno
             tipoLinha = Mid(retorno, 175, 2)
             If tipoLinha = "59" Then
 
-                ValorTítulo = Convert.ToDouble(Mid(retorno, 78, 15) / 100)
+                ValorTítulo = Mid(retorno, 78, 15) / 100
                 vecto = Mid(retorno, 70, 2) & "/" & Mid(retorno, 72, 2) & "/" & Mid(retorno, 74, 4)
 
                 Nome = Trim(Mid(retorno, 144, 40))
@@ -461,14 +461,14 @@ Public Class frmRetorno
                 ValorPago = FormatCurrency(Mid(retorno, 78, 15) / 100, , , , )
 
 
-                MultaJuros = Convert.ToDouble(Mid(retorno, 18, 15) / 100)
+                MultaJuros = Mid(retorno, 18, 15) / 100
                 outrosCreditos = Mid(retorno, 123, 15) / 100
 
                 If ocorrenciaTitulo = "03" Then
                     MsgBox("Titulo: " & NumeroDoTitulo & "")
                 End If
 
-                addLinha(Nome, NumeroDoTitulo, numeroBanco, Convert.ToString(Dataocorrencia), Replace(FormatCurrency(ValorTítulo, , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(ValorPago), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(MultaJuros), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(outrosCreditos), , , , ), "R$", ""), ocorrenciaTitulo, vecto, DataCredito)
+                addLinha(Nome, NumeroDoTitulo, numeroBanco, Dataocorrencia, Replace(FormatCurrency(ValorTítulo, , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(ValorPago), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(MultaJuros), , , , ), "R$", ""), Replace(FormatCurrency(Convert.ToString(outrosCreditos), , , , ), "R$", ""), ocorrenciaTitulo, vecto, DataCredito)
                 MultaJuros += outrosCreditos
                 ValorPago -= MultaJuros
             End If
@@ -567,8 +567,7 @@ Public Class frmRetorno
         Finally
             drRec.Close()
         End Try
-        verificaNumBanco = resp
-        Return verificaNumBanco
+        Return resp
     End Function
 
     ''' <summary>
@@ -699,7 +698,7 @@ Public Class frmRetorno
                 cmd4.Parameters.AddWithValue("?", numeroBanco)
                 cmd4.Parameters.AddWithValue("?", filtro)
                 ' This is only a warning; the update below still runs.
-                If Convert.ToDouble(ValorTítulo) > Convert.ToDouble(ValorPago) And (codOcorrencia = "06" Or codOcorrencia = "07" Or codOcorrencia = "08") Then
+                If ValorTítulo > Convert.ToDouble(ValorPago) And (codOcorrencia = "06" Or codOcorrencia = "07" Or codOcorrencia = "08") Then
                     MsgBox("Valor do Título Maior é que o Valor do Pagamento!!!..." & vbNewLine & "Numero do Título: " & NumeroTitulo & " - Valor do Título: " & Replace(FormatCurrency(Convert.ToString(ValorTítulo), , , , ), "R$", "") & " | Valor Pago: " & ValorPago)
                 End If
                 rolarBarra()
@@ -739,15 +738,12 @@ Public Class frmRetorno
     ''' <param name="Destino">Caminho de destino onde o documento será movido.</param>
     Public Sub ProcurarDocumento(Identificador As String, Numdoc As String, Destino As String)
 
-        Dim Identif As String = Identificador
-        Dim NomeDestino As String = Destino
-
         ' Obter o caminho para a pasta 'Downloads'
         Dim pastaDownloads As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "Downloads")
 
         If System.IO.Directory.Exists(pastaDownloads) Then
             ' Procurar por arquivos que contenham o identificador exato no nome
-            Dim arquivos As String() = System.IO.Directory.GetFiles(pastaDownloads, "*" & Identif & "*")
+            Dim arquivos As String() = System.IO.Directory.GetFiles(pastaDownloads, "*" & Identificador & "*")
 
             If arquivos.Length > 0 Then
                 ' Iterar sobre os arquivos encontrados e movê-los para a pasta de destino
@@ -755,10 +751,10 @@ Public Class frmRetorno
                     ' Every match gets the same name, the title number plus its own extension. A
                     ' second match with the same extension gets the "já exista" message and stays
                     ' in Downloads.
-                    Dim novoNome As String = IO.Path.Combine(NomeDestino, Numdoc & System.IO.Path.GetExtension(arquivo))
+                    Dim novoNome As String = IO.Path.Combine(Destino, Numdoc & System.IO.Path.GetExtension(arquivo))
                     ' Path.Combine returns its second argument when that is already rooted, so
                     ' with a rooted Destino this equals novoNome.
-                    Dim novoCaminho As String = IO.Path.Combine(NomeDestino, novoNome)
+                    Dim novoCaminho As String = IO.Path.Combine(Destino, novoNome)
 
                     ' An existing document is never overwritten.
                     If Not System.IO.File.Exists(novoCaminho) Then
@@ -770,10 +766,10 @@ Public Class frmRetorno
 
             Else
                 ' Caso nenhum arquivo seja encontrado, exibir mensagem de erro
-                MsgBox("Nenhum arquivo encontrado na pasta 'Downloads' com o número do documento: " & Identif & ", verificar", MsgBoxStyle.Information)
+                MsgBox("Nenhum arquivo encontrado na pasta 'Downloads' com o número do documento: " & Identificador & ", verificar", MsgBoxStyle.Information)
             End If
         Else
-            MsgBox("Pasta 'Downloads' não encontrada. " & Identif, MsgBoxStyle.Critical)
+            MsgBox("Pasta 'Downloads' não encontrada. " & Identificador, MsgBoxStyle.Critical)
 
         End If
 
@@ -852,12 +848,10 @@ Public Class frmRetorno
     ''' Returns the title number stored for a bank number, or "" when none matches.
     ''' </summary>
     Public Function getBuscaNumBanco(NumBanco As String)
-        Dim conbusca As New OleDbConnection
+        Dim conbusca As New OleDbConnection(ConnectionString)
         Dim numeroTitulo As Object
-        conbusca = New OleDbConnection(ConnectionString)
         Dim cmdbusca As New OleDbCommand("SELECT numerotitulo,numbanco from recebimento where numbanco=?", conbusca)
         cmdbusca.Parameters.AddWithValue("?", If(NumBanco, ""))
-        cmdbusca.Connection = conbusca
         If conbusca.State = ConnectionState.Closed Then conbusca.Open()
         Try
             Dim dadosbusca As OleDbDataReader = cmdbusca.ExecuteReader
